@@ -1,6 +1,6 @@
 Imports CefSharp
 Imports CefSharp.WinForms
-Imports Apowersoft.CommUtilities
+Imports Zenvitor.CommUtilities
 
 ''' <summary>
 ''' Holds the CefSharp handler classes that connect the embedded browser to the application; each
@@ -139,7 +139,7 @@ Public Class CEF
                     Case 200 '生成日志报告
                         Utils.OpenFile(Config.LogFile)
                     Case 201 '打开数据目录
-                        Utils.OpenFile(Apowersoft.CommUtilities.Config.UserAppDataPath)
+                        Utils.OpenFile(Zenvitor.CommUtilities.Config.UserAppDataPath)
                 End Select
             Catch ex As Exception
 

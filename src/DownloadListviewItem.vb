@@ -131,7 +131,7 @@ Public Class DownloadListviewItem
         SubItems.Add(title)
         SubItems.Add(NA)
         SubItems.Add(NA)
-        SubItems.Add(CreatedAt.ToString("yyyy-MM-dd hh:mm:ss"))
+        SubItems.Add(CreatedAt.ToString("yyyy-MM-dd HH:mm:ss"))
 
         ' New tasks always start as Paused.
         Status = DownloadStatus.Paused
@@ -159,7 +159,7 @@ Public Class DownloadListviewItem
         SubItems.Add(title)
         SubItems.Add(size_str)
         SubItems.Add(progress_str)
-        SubItems.Add(CreatedAt.ToString("yyyy-MM-dd hh:mm:ss"))
+        SubItems.Add(CreatedAt.ToString("yyyy-MM-dd HH:mm:ss"))
 
         ' Set only after m_parentListview is assigned, because the setter marshals through it.
         Me.Status = task_status

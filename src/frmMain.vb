@@ -35,7 +35,7 @@ Public Class frmMain
 
     Private Shared Sub InitializeCefSettings()
         Try
-            If Cef.IsInitialized Then Return
+            If CefSharp.Cef.IsInitialized Then Return
 
             Dim settings As CefSettings = New CefSettings()
             settings.CachePath = Config.CefCacheDir
@@ -44,9 +44,9 @@ Public Class frmMain
 
             settings.CefCommandLineArgs.Add("allow-file-access-from-files", "1")
 
-            Cef.EnableHighDPISupport()
+            CefSharp.Cef.EnableHighDPISupport()
 
-            Cef.Initialize(settings)
+            CefSharp.Cef.Initialize(settings)
         Catch ex As Exception
             Logger.Log.e(ex)
         End Try
