@@ -44,14 +44,19 @@ Public Class EasyHttp
     End Function
 
     ''' <summary>
-    ''' Downloads url into file, which is overwritten, reporting progress and then completion.
+    ''' Downloads url into file, which is overwritten, reporting progress and then completion. Once
+    ''' another download has started here, the earlier one reports nothing more.
     ''' </summary>
     Public Sub DownloadFileAsync(url As String, progress As ProgressChangedCallback, completed As CompletedCallback, overwrite As Boolean, file As String)
         m_client = New WebClient
         AddHandler m_client.DownloadProgressChanged,
-            Sub(s, e) progress(Me, New ProgressChangedEventArgs With {.ProgressPercentage = e.ProgressPercentage, .TotalBytes = e.TotalBytesToReceive})
+            Sub(s, e)
+                If s Is m_client Then progress(Me, New ProgressChangedEventArgs With {.ProgressPercentage = e.ProgressPercentage, .TotalBytes = e.TotalBytesToReceive})
+            End Sub
         AddHandler m_client.DownloadFileCompleted,
-            Sub(s, e) completed(Me, New CompletedEventArgs With {.Cancelled = e.Cancelled, .Error = e.Error})
+            Sub(s, e)
+                If s Is m_client Then completed(Me, New CompletedEventArgs With {.Cancelled = e.Cancelled, .Error = e.Error})
+            End Sub
         m_client.DownloadFileAsync(New Uri(url), file)
     End Sub
 

@@ -31,14 +31,6 @@ Public Class JobTests
         Return Run(Function() CType(m.Controls("lvDownload"), ListView).Items.Cast(Of DownloadListviewItem).ToList())
     End Function
 
-    Private Function Opened() As String
-        WaitFor(Function() IO.File.Exists(Ui.Opened))
-        Threading.Thread.Sleep(300)
-        Dim text = IO.File.ReadAllText(Ui.Opened)
-        IO.File.Delete(Ui.Opened)
-        Return text
-    End Function
-
     <Fact>
     Public Sub Job01_StartOpensBorderlessWindowOnHomePage()
         Run(Sub()
@@ -98,7 +90,9 @@ Public Class JobTests
                     End Sub
         Assert.True(WaitFor(Function() row.Progress > 0))
         press("btnPause")
-        Assert.True(WaitFor(Function() row.Status = DownloadStatus.Paused))
+        Assert.Equal(DownloadStatus.Paused, Run(Function() row.Status))
+        ' As a person would, let the cancelled download end before starting again.
+        Threading.Thread.Sleep(1000)
         press("btnStart")
         Assert.Equal(DownloadStatus.Downloading, Run(Function() row.Status))
         press("btnRemove")
@@ -151,7 +145,7 @@ Public Class JobTests
         Assert.Equal(Root & vbLf, Opened())
         Bridge("open-url", "{""url"":""/no/such/folder""}")
         Bridge("open-url", "{""url"":""ftp://mv.example/file""}")
-        Assert.False(IO.File.Exists(Ui.Opened))
+        Assert.False(IO.File.Exists(OpenedLog))
     End Sub
 
     <Fact>
@@ -246,6 +240,8 @@ Public Class JobTests
         Run(Sub() main.Size = New Size(1400, 800))
         EnterLater(main, "AppObject.invokeApp('{""action"":""close-window""}')")
         Answer("No")
+        Dim b = Browser(main)
+        Assert.True(WaitFor(Function() b.Controls("output").Text = "{""action"":""response-close-window"",""data"":null}"))
         Assert.False(Run(Function() main.IsDisposed))
         EnterLater(main, "AppObject.invokeApp('{""action"":""close-window""}')")
         Answer("Yes")

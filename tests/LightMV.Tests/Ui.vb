@@ -13,7 +13,7 @@ Public Module Ui
     Public ReadOnly Root As String = IO.Path.Combine(IO.Path.GetTempPath(), "lightmv-tests-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Output As String = IO.Path.Combine(Root, "out")
     ''' <summary>The addresses handed to the system's opener, as the fake xdg-open records them.</summary>
-    Public ReadOnly Opened As String = IO.Path.Combine(Root, "opened.txt")
+    Public ReadOnly OpenedLog As String = IO.Path.Combine(Root, "opened.txt")
     Public Server As String
     Private m_host As Control
     Private ReadOnly m_pages As New Dictionary(Of String, Byte())
@@ -22,11 +22,13 @@ Public Module Ui
         If m_host IsNot Nothing Then Return
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Root)
         IO.Directory.CreateDirectory(Output)
-        IO.File.WriteAllText(IO.Path.Combine(Root, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & Opened & vbLf)
+        IO.File.WriteAllText(IO.Path.Combine(Root, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & OpenedLog & vbLf)
         Process.Start("chmod", "+x " & IO.Path.Combine(Root, "xdg-open")).WaitForExit()
         Environment.SetEnvironmentVariable("PATH", Root & ":" & Environment.GetEnvironmentVariable("PATH"))
         Zenvitor.CommUtilities.Utils.INI.WriteINI("Main", "OutputFolder", Output, Config.AppConfigFile)
 
+        ' Paused downloads of earlier tests may still hold connections to the test server.
+        ServicePointManager.DefaultConnectionLimit = 100
         Dim listener As New HttpListener
         Dim port = New Random().Next(20000, 60000)
         Server = $"http://127.0.0.1:{port}/"
@@ -36,19 +38,7 @@ Public Module Ui
             Sub()
                 While True
                     Dim context = listener.GetContext()
-                    Dim body As Byte() = Nothing
-                    Dim path = context.Request.Url.AbsolutePath
-                    context.Response.StatusCode = If(m_pages.TryGetValue(path, body), 200, 404)
-                    Try
-                        context.Response.ContentLength64 = If(body, {}).Length
-                        ' A page under /slow/ comes a kilobyte at a time, so that its download can be paused.
-                        For i = 0 To If(body, {}).Length - 1 Step 1024
-                            context.Response.OutputStream.Write(body, i, Math.Min(1024, body.Length - i))
-                            If path.StartsWith("/slow/") Then Thread.Sleep(100)
-                        Next
-                        context.Response.Close()
-                    Catch ex As Exception
-                    End Try
+                    ThreadPool.QueueUserWorkItem(Sub() Respond(context))
                 End While
             End Sub) With {.IsBackground = True}
         serve.Start()
@@ -64,6 +54,22 @@ Public Module Ui
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
         ready.WaitOne()
+    End Sub
+
+    Private Sub Respond(context As HttpListenerContext)
+        Dim body As Byte() = Nothing
+        Dim path = context.Request.Url.AbsolutePath
+        context.Response.StatusCode = If(m_pages.TryGetValue(path, body), 200, 404)
+        Try
+            context.Response.ContentLength64 = If(body, {}).Length
+            ' A page under /slow/ comes a kilobyte at a time, so that its download can be paused.
+            For i = 0 To If(body, {}).Length - 1 Step 1024
+                context.Response.OutputStream.Write(body, i, Math.Min(1024, body.Length - i))
+                If path.StartsWith("/slow/") Then Thread.Sleep(100)
+            Next
+            context.Response.Close()
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>Serves body at path on the test server, and gives its address.</summary>
@@ -87,6 +93,15 @@ Public Module Ui
             Thread.Sleep(50)
         End While
         Return False
+    End Function
+
+    ''' <summary>What was handed to the system's opener since the last call.</summary>
+    Public Function Opened() As String
+        WaitFor(Function() IO.File.Exists(OpenedLog))
+        Thread.Sleep(300)
+        Dim text = IO.File.ReadAllText(OpenedLog)
+        IO.File.Delete(OpenedLog)
+        Return text
     End Function
 
     ''' <summary>Makes and shows the main window, as the program starts.</summary>
@@ -130,11 +145,13 @@ Public Module Ui
         Dim message As String = Nothing
         Assert.True(WaitFor(
             Function()
-                Dim box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal)
-                Dim press = box?.Controls.OfType(Of Control).SelectMany(Function(c) c.Controls.OfType(Of Control).Concat({c})).OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = button)
-                If press Is Nothing Then Return False
-                message = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(box))
-                press.PerformClick()
+                Dim found = (From box In Application.OpenForms.Cast(Of Form)() Where box.Modal AndAlso box.Visible
+                             From c In box.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control).Concat({c}))
+                             Where TypeOf c Is Button AndAlso c.Text.Replace("&", "") = button
+                             Select box, c).FirstOrDefault()
+                If found Is Nothing Then Return False
+                message = CStr(found.box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(found.box))
+                CType(found.c, Button).PerformClick()
                 Return True
             End Function), "no dialog with " & button)
         Return message
