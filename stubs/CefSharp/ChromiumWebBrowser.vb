@@ -47,12 +47,12 @@ Namespace CefSharp.WinForms
         ''' What a person types in place of the page: a bound object's method call or an address.
         ''' </summary>
         Public Sub EnterLine(line As String)
-            Dim call_ = Regex.Match(line.Trim(), "^(\w+)\.(\w+)\('(.*)'\)$")
+            Dim script = Regex.Match(line.Trim(), "^(\w+)\.(\w+)\('(.*)'\)$")
             Try
-                If call_.Success Then
-                    Dim obj = m_objects(call_.Groups(1).Value)
-                    Dim method = obj.GetType().GetMethod(call_.Groups(2).Value, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
-                    Dim answer = method.Invoke(obj, {call_.Groups(3).Value})
+                If script.Success Then
+                    Dim obj = m_objects(script.Groups(1).Value)
+                    Dim method = obj.GetType().GetMethod(script.Groups(2).Value, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
+                    Dim answer = method.Invoke(obj, {script.Groups(3).Value})
                     If method.ReturnType IsNot GetType(Void) Then m_output.Text = CStr(answer)
                 Else
                     Load(line.Trim())
