@@ -27,6 +27,8 @@ Public Class frmDownloadManager
 
         ' 在 InitializeComponent() 调用之后添加任何初始化。
         Owner = ParentContainer
+        ' The rows are written once more when the program ends with its main window.
+        If ParentContainer IsNot Nothing Then AddHandler ParentContainer.FormClosed, Sub() SaveTasks()
         Icon = My.Resources.icon
         Font = SystemFonts.DefaultFont
 
@@ -68,11 +70,6 @@ Public Class frmDownloadManager
             e.Cancel = True
             Hide()
         End If
-    End Sub
-
-    Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
-        MyBase.OnFormClosed(e)
-        SaveTasks()
     End Sub
 
     Public Sub AddDownload(url As String, id As String, title As String)

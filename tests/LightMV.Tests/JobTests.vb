@@ -109,7 +109,10 @@ Public Class JobTests
         Dim task = Serve("/task6.json", "{""data"":{}}")
         Enter(main, task & "?app-action=download&task_id=6&task_title=Kept")
         Assert.True(WaitFor(Function() Rows().Any(Function(r) r.Text = "6" AndAlso r.Status = DownloadStatus.Failed)))
-        Run(Sub() main.Dispose())
+        EnterLater(main, "AppObject.invokeApp('{""action"":""close-window""}')")
+        Answer("Yes")
+        Assert.True(WaitFor(Function() main.IsDisposed))
+        Run(Sub() frmDownloadManager.Instance.Dispose())
         Dim again = StartMain()
         Try
             Run(Sub() frmDownloadManager.Instance.Show())

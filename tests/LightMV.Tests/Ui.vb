@@ -157,7 +157,11 @@ Public Module Ui
         Return message
     End Function
 
+    ''' <summary>Ends the program: its main window and the download list that it owns.</summary>
     Public Sub Close(main As frmMain)
-        Run(Sub() main.Dispose())
+        Run(Sub()
+                main.Dispose()
+                frmDownloadManager.Instance.Dispose()
+            End Sub)
     End Sub
 End Module
