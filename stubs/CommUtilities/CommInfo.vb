@@ -23,11 +23,15 @@ Public Class CommProduct
     End Class
 
     ''' <summary>
+    ''' The catalog, read once: the program asks for its product info many times.
+    ''' </summary>
+    Private Shared ReadOnly m_catalog As New Lazy(Of XDocument)(Function() XDocument.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "products.xml")))
+
+    ''' <summary>
     ''' The product of that id in the catalog, named in the language when the catalog has that name.
     ''' </summary>
     Public Shared Function GetProductInfo(id As enumProductID, language As String, appType As String) As CommProductInfo
-        Dim catalog = XDocument.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "products.xml"))
-        Dim product = catalog.Root.Elements("product").First(Function(p) CInt(p.@id) = id)
+        Dim product = m_catalog.Value.Root.Elements("product").First(Function(p) CInt(p.@id) = id)
         Dim names = product.Elements("name")
         Return New CommProductInfo With {
             .ID = id,

@@ -25,14 +25,23 @@ Public Class Lang
     ''' </summary>
     Public Shared Function GetComm(key As String) As String
         For Each name In {CurrentLanguageName, "English"}
-            Dim file = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Lang", name & ".xml")
-            If IO.File.Exists(file) Then
-                Dim doc As New XmlDocument
-                doc.Load(file)
-                Dim node = doc.SelectSingleNode($"/Zenvitor/item[@name='{key}']")
-                If node IsNot Nothing Then Return node.InnerText
+            Dim doc As XmlDocument = Nothing
+            If Not m_files.TryGetValue(name, doc) Then
+                Dim file = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Lang", name & ".xml")
+                If IO.File.Exists(file) Then
+                    doc = New XmlDocument
+                    doc.Load(file)
+                End If
+                m_files(name) = doc
             End If
+            Dim node = doc?.SelectSingleNode($"/Zenvitor/item[@name='{key}']")
+            If node IsNot Nothing Then Return node.InnerText
         Next
         Return key
     End Function
+
+    ''' <summary>
+    ''' Each language's file, read on first use; Nothing where there is none.
+    ''' </summary>
+    Private Shared ReadOnly m_files As New Dictionary(Of String, XmlDocument)
 End Class
