@@ -149,7 +149,8 @@ Public Class Utils
     ''' Leaves out the characters that a file name can't hold.
     ''' </summary>
     Public Shared Function RemoveInvalidChars(name As String) As String
-        Return String.Concat(name.Where(Function(c) Not IO.Path.GetInvalidFileNameChars().Contains(c)))
+        Dim invalid = IO.Path.GetInvalidFileNameChars()
+        Return String.Concat(name.Where(Function(c) Not invalid.Contains(c)))
     End Function
 
     ''' <summary>
