@@ -212,8 +212,8 @@ Public Class CEF
         ''' implementation.
         ''' </summary>
         Public Function OnFileDialog(browserControl As IWebBrowser, browser As IBrowser, mode As CefSharp.CefFileDialogMode, title As String, defaultFilePath As String, acceptFilters As System.Collections.Generic.List(Of String), selectedAcceptFilter As Integer, callback As IFileDialogCallback) As Boolean Implements IDialogHandler.OnFileDialog
-            ' And -1 keeps every bit, so multiselect is True for every mode value other than 0.
-            Dim selectFiles = m_callback(acceptFilters, (CInt(mode) And -1) <> 0)
+            ' Only the mode's type bits count, not its flags, so multiselect is True for OpenMultiple alone.
+            Dim selectFiles = m_callback(acceptFilters, (mode And CefSharp.CefFileDialogMode.TypeMask) = CefSharp.CefFileDialogMode.OpenMultiple)
             ' Files are passed on only when at least one path came back; Nothing and an empty list
             ' both cancel.
             If selectFiles IsNot Nothing AndAlso selectFiles.Count > 0 Then
@@ -444,7 +444,7 @@ Public Class CEF
 
 
         Public Function OnProtocolExecution(browserControl As IWebBrowser, browser As IBrowser, url As String) As Boolean Implements IRequestHandler.OnProtocolExecution
-            Return True
+            Return False
         End Function
 
 

@@ -221,7 +221,7 @@ Public Class DownloadListviewItem
             Status = DownloadStatus.Paused
         ElseIf Not e.Error Is Nothing Then
             Status = DownloadStatus.Failed
-            Log = e.ToString
+            Log = e.Error.Message
         Else
             Status = DownloadStatus.Completed
         End If

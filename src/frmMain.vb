@@ -259,6 +259,7 @@ Public Class frmMain
         g.DrawLine(p, New Point(0, Height - 1), New Point(Width - 1, Height - 1))
         g.DrawLine(p, New Point(Width - 1, 0), New Point(Width - 1, Height - 1))
         g.DrawLine(p, New Point(0, 0), New Point(Width - 1, 0))
+        p.Dispose()
     End Sub
 
     Private Function OnBeforeResourceLoadCallback(request As IRequest) As CefReturnValue
@@ -374,7 +375,7 @@ Public Class frmMain
 
             Select Case action
                 Case "move-window"
-                    If WindowState <> FormWindowState.Maximized Then
+                    If Invoke(Function() WindowState) <> FormWindowState.Maximized Then
                         BeginInvoke(
                             Sub()
                                 Win32.ReleaseCapture()
@@ -383,42 +384,54 @@ Public Class frmMain
                     End If
 
                 Case "close-window"
-                    Close()
+                    Invoke(Sub() Close())
 
                 Case "maximize-window"
-                    WindowState = FormWindowState.Maximized
+                    Invoke(
+                        Sub()
+                            WindowState = FormWindowState.Maximized
 
-                    reto = New With {
-                        .state = WindowState,
-                        .desc = WindowState.ToString()
-                    }
+                            reto = New With {
+                                .state = WindowState,
+                                .desc = WindowState.ToString()
+                            }
+                        End Sub)
                 Case "normalize-window"
-                    WindowState = FormWindowState.Normal
+                    Invoke(
+                        Sub()
+                            WindowState = FormWindowState.Normal
 
-                    reto = New With {
-                        .state = WindowState,
-                        .desc = WindowState.ToString()
-                    }
+                            reto = New With {
+                                .state = WindowState,
+                                .desc = WindowState.ToString()
+                            }
+                        End Sub)
                 Case "minimize-window"
-                    WindowState = FormWindowState.Minimized
+                    Invoke(
+                        Sub()
+                            WindowState = FormWindowState.Minimized
 
-                    reto = New With {
-                        .state = WindowState,
-                        .desc = WindowState.ToString()
-                    }
+                            reto = New With {
+                                .state = WindowState,
+                                .desc = WindowState.ToString()
+                            }
+                        End Sub)
                 Case "border-window"
-                    m_browser.SuspendLayout()
+                    Invoke(
+                        Sub()
+                            m_browser.SuspendLayout()
 
-                    If Utils.GetJsonValueFromKey(CType(out, JObject), "border", "") = 1 Then
-                        FormBorderStyle = FormBorderStyle.Sizable
+                            If Utils.GetJsonValueFromKey(CType(out, JObject), "border", "") = 1 Then
+                                FormBorderStyle = FormBorderStyle.Sizable
 
-                        Icon = My.Resources.icon
-                    Else
-                        FormBorderStyle = FormBorderStyle.None
-                    End If
+                                Icon = My.Resources.icon
+                            Else
+                                FormBorderStyle = FormBorderStyle.None
+                            End If
 
-                    m_browser.Size = ClientSize
-                    m_browser.ResumeLayout()
+                            m_browser.Size = ClientSize
+                            m_browser.ResumeLayout()
+                        End Sub)
                 Case "open-url"
                     Dim result = Utils.GetJsonValueFromKey(CType(out, JObject), "url", "")
 
@@ -445,7 +458,7 @@ Public Class frmMain
                 Case "set-config"
                     Dim key = Utils.GetJsonValueFromKey(CType(out, JObject), "key", "")
                     Dim val = Utils.GetJsonValueFromKey(CType(out, JObject), "value", "")
-                    Dim result = Config.SetAppConf(key, val, "Main")
+                    Dim result = Invoke(Function() Config.SetAppConf(key, val, "Main"))
 
                     reto = New With {
                         .key = key,
@@ -494,6 +507,7 @@ Public Class frmMain
                                     .folder = Nothing
                                 }
                            End If
+                           fbd.Dispose()
                        End Sub
                    )
                 Case "web-debug"

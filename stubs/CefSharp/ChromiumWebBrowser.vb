@@ -45,22 +45,34 @@ Namespace CefSharp.WinForms
 
         ''' <summary>
         ''' What a person types in place of the page: a bound object's method call or an address.
+        ''' As in CefSharp, the method runs on a thread of its own while the window goes on; its
+        ''' answer is shown when it comes, and the task that is given back ends then.
         ''' </summary>
-        Public Sub EnterLine(line As String)
+        Public Function EnterLine(line As String) As Threading.Tasks.Task
             Dim script = Regex.Match(line.Trim(), "^(\w+)\.(\w+)\('(.*)'\)$")
             Try
                 If script.Success Then
                     Dim obj = m_objects(script.Groups(1).Value)
                     Dim method = obj.GetType().GetMethod(script.Groups(2).Value, Reflection.BindingFlags.IgnoreCase Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance)
-                    Dim answer = method.Invoke(obj, {script.Groups(3).Value})
-                    If method.ReturnType IsNot GetType(Void) Then m_output.Text = CStr(answer)
+                    Return Threading.Tasks.Task.Run(
+                        Sub()
+                            Dim answer As String
+                            Try
+                                answer = CStr(method.Invoke(obj, {script.Groups(3).Value}))
+                                If method.ReturnType Is GetType(Void) Then Return
+                            Catch ex As Exception
+                                answer = ex.GetBaseException().Message
+                            End Try
+                            Invoke(Sub() m_output.Text = answer)
+                        End Sub)
                 Else
                     Load(line.Trim())
                 End If
             Catch ex As Exception
                 m_output.Text = ex.GetBaseException().Message
             End Try
-        End Sub
+            Return Threading.Tasks.Task.CompletedTask
+        End Function
 
         ''' <summary>
         ''' A resource request: the handler may change the request's Url; Continue makes it the
@@ -80,7 +92,8 @@ Namespace CefSharp.WinForms
 
         Public Sub ExecuteScriptAsync(methodName As String, ParamArray args As Object())
             Dim quoted = args.Select(Function(a) """" & a.ToString().Replace("\", "\\").Replace("""", "\""") & """")
-            m_output.Text = $"{methodName}({String.Join(", ", quoted)})"
+            Dim text = $"{methodName}({String.Join(", ", quoted)})"
+            If InvokeRequired Then Invoke(Sub() m_output.Text = text) Else m_output.Text = text
         End Sub
 
         Public Sub Reload(Optional ignoreCache As Boolean = False) Implements IBrowser.Reload

@@ -93,6 +93,8 @@ Namespace CefSharp
 
     Public Enum CefFileDialogMode
         Open = 0
+        OpenMultiple = 1
+        TypeMask = &HFF
     End Enum
 
     Public Enum DragOperationsMask As UInteger

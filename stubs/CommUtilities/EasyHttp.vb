@@ -21,10 +21,6 @@ Public Class EasyHttp
         Inherits EventArgs
         Public Property Cancelled As Boolean
         Public Property [Error] As Exception
-
-        Public Overrides Function ToString() As String
-            Return If([Error] IsNot Nothing, "Failed: " & [Error].Message, If(Cancelled, "Cancelled", "Completed"))
-        End Function
     End Class
 
     Private m_client As WebClient = Nothing

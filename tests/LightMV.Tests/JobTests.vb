@@ -228,6 +228,7 @@ Public Class JobTests
         Assert.True(requests.OnOpenUrlFromTab(Nothing, Nothing, Nothing, "https://mv.example/", WindowOpenDisposition.Unknown, True))
         Assert.False(requests.OnBeforeBrowse(Nothing, Nothing, Nothing, Nothing, False))
         Assert.Equal(CefReturnValue.Continue, requests.OnBeforeResourceLoad(Nothing, Nothing, Nothing, Nothing, Nothing))
+        Assert.False(requests.OnProtocolExecution(Nothing, Nothing, "mailto:help@mv.example"))
         Dim chooser As New FileDialogCallback
         Assert.True(New CEF.DialogHandler(Function(filters, multi) New List(Of String) From {"/a.mp4"}).OnFileDialog(Nothing, Nothing, CefFileDialogMode.Open, "", "", Nothing, 2, chooser))
         Assert.Equal("2:/a.mp4", chooser.Answer)

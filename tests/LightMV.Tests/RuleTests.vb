@@ -125,7 +125,7 @@ Public Class RuleTests
         Threading.Thread.Sleep(500)
         Assert.Equal(DownloadStatus.Paused, rows(2).Status)
         Assert.Equal("", rows(0).Log)
-        Assert.StartsWith("Failed:", rows(1).Log)
+        Assert.Contains("404", rows(1).Log)
     End Sub
 
     <Fact>
@@ -160,10 +160,10 @@ Public Class RuleTests
                                             multiselect.Add(multi)
                                             Return Nothing
                                         End Function)
-        For Each mode In {0, 1, 3}
+        For Each mode In {0, 1, 3, &H2000001}
             ask.OnFileDialog(Nothing, Nothing, CType(mode, CefFileDialogMode), "", "", Nothing, 0, New FileDialogCallback)
         Next
-        Assert.Equal({False, True, True}, multiselect)
+        Assert.Equal({False, True, False, True}, multiselect)
     End Sub
 
     <Fact>

@@ -21,6 +21,7 @@ Public Module Ui
     Public Sub Start()
         If m_host IsNot Nothing Then Return
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Root)
+        Control.CheckForIllegalCrossThreadCalls = True
         IO.Directory.CreateDirectory(Output)
         IO.File.WriteAllText(IO.Path.Combine(Root, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & OpenedLog & vbLf)
         Process.Start("chmod", "+x " & IO.Path.Combine(Root, "xdg-open")).WaitForExit()
@@ -120,10 +121,8 @@ Public Module Ui
     ''' <summary>Types a line into the browser stand-in, in place of the page, and gives what it shows.</summary>
     Public Function Enter(main As frmMain, line As String) As String
         Dim b = Browser(main)
-        Return Run(Function()
-                       b.EnterLine(line)
-                       Return b.Controls("output").Text
-                   End Function)
+        Run(Function() b.EnterLine(line)).Wait()
+        Return Run(Function() b.Controls("output").Text)
     End Function
 
     Public Function Address(main As frmMain) As String
