@@ -110,11 +110,11 @@ Public Class CEF
             ' An exception in any branch is swallowed, and the method still returns False.
             Try
                 Select Case commandId
-                    Case CType(CefMenuCommand.Reload, CefMenuCommand)        '=    102,  // Reload the page.
+                    Case CefMenuCommand.Reload ' Reload the page.
                         browser.Reload()
-                    Case CType(CefMenuCommand.ReloadNoCache, CefMenuCommand)  '= 103,  // Reload the page ignoring any cached data.
+                    Case CefMenuCommand.ReloadNoCache ' Reload the page ignoring any cached data.
                         browser.Reload(True)
-                    Case CType(CefMenuCommand.Copy, CefMenuCommand)
+                    Case CefMenuCommand.Copy
                         ' Clipboard.SetText throws on a null or empty string and when another
                         ' process holds the clipboard. This inner Catch keeps those cases local to
                         ' the Copy command.
