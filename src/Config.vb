@@ -11,8 +11,8 @@ Public Class Config
         End Get
     End Property
 
-    Public Delegate Sub OnLaunageChangedEventHandler(lang As String)
-    Public Shared Event OnLaunageChanged As OnLaunageChangedEventHandler
+    Public Delegate Sub OnLanguageChangedEventHandler(lang As String)
+    Public Shared Event OnLanguageChanged As OnLanguageChangedEventHandler
 
     ''' <summary>
     ''' Computed on every read, so it follows the current DpiScale; at a scale of 1.5 it is 2049 x
@@ -137,7 +137,7 @@ Public Class Config
         ' Raised after the write whatever the write returned; an empty language never fires the
         ' event.
         If key = "Language" AndAlso Not String.IsNullOrEmpty(value) Then
-            RaiseEvent OnLaunageChanged(value)
+            RaiseEvent OnLanguageChanged(value)
         End If
         Return r
     End Function

@@ -146,7 +146,7 @@ Public Class frmMain
 
             CommInfo.Init(GetCommWindowInfo(), GetCommAppInfo(), GetCommUrlInfo())
 
-            AddHandler Config.OnLaunageChanged,
+            AddHandler Config.OnLanguageChanged,
             Sub(languageName As String)
                 Lang.CurrentLanguageName = languageName
                 CommInfo.AppInfo = GetCommAppInfo()

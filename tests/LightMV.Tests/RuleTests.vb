@@ -41,8 +41,8 @@ Public Class RuleTests
     <Fact>
     Public Sub AppConfDefaultsAndLanguageEvent()
         Dim raised As New List(Of String)
-        Dim handler As Config.OnLaunageChangedEventHandler = Sub(language) raised.Add(language)
-        AddHandler Config.OnLaunageChanged, handler
+        Dim handler As Config.OnLanguageChangedEventHandler = Sub(language) raised.Add(language)
+        AddHandler Config.OnLanguageChanged, handler
         Try
             Run(Sub()
                     Config.SetAppConf("Language", "")
@@ -55,7 +55,7 @@ Public Class RuleTests
             Assert.Equal({"English"}, raised)
             Assert.Equal(Config.MyDocuments, IO.Path.GetDirectoryName(GetIni("OutputFolder")))
         Finally
-            RemoveHandler Config.OnLaunageChanged, handler
+            RemoveHandler Config.OnLanguageChanged, handler
             SetIni("OutputFolder", Output)
         End Try
     End Sub
