@@ -379,7 +379,7 @@ Public Class frmMain
                         BeginInvoke(
                             Sub()
                                 Win32.ReleaseCapture()
-                                Win32.SendMessage(Handle, 161, 2, 0)
+                                Win32.SendMessage(Handle, Win32.WM_NCLBUTTONDOWN, Win32.HTCAPTION, 0)
                             End Sub)
                     End If
 
