@@ -187,7 +187,7 @@ Public Class frmMain
 
             If String.IsNullOrEmpty(Config.AppType) Then
                 m_uri_query =
-                    If(border_none, $"border=none&appfrom=win", "appfrom=win")
+                    If(border_none, "border=none&appfrom=win", "appfrom=win")
             Else
                 m_uri_query =
                     If(border_none, $"border=none&apptype={Config.AppType}&appfrom=win", $"apptype={Config.AppType}&appfrom=win")
