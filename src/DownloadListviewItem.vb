@@ -67,9 +67,7 @@ Public Class DownloadListviewItem
     ''' assigned before any property setter runs.
     ''' </summary>
     Private Sub invoke(func As Action)
-        m_parentListview.Invoke(Sub()
-                                    func()
-                                End Sub)
+        m_parentListview.Invoke(func)
     End Sub
 
     Public Property CreatedAt As Date = Now
