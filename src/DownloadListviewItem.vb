@@ -171,8 +171,8 @@ Public Class DownloadListviewItem
     Public Sub StartDownload()
         Status = DownloadStatus.Downloading
 
-        Dim sh As New System.ComponentModel.BackgroundWorker
-        AddHandler sh.DoWork,
+        Dim worker As New System.ComponentModel.BackgroundWorker
+        AddHandler worker.DoWork,
             Sub()
                 ' This uses the shared EasyHttp.Get and not m_easyhttp, so StopDownload cannot
                 ' cancel this request.
@@ -184,7 +184,7 @@ Public Class DownloadListviewItem
                 End If
             End Sub
 
-        AddHandler sh.RunWorkerCompleted,
+        AddHandler worker.RunWorkerCompleted,
             Sub()
                 ' Runs after DoWork. If the JSON was empty or had no data.url, the task is marked
                 ' Failed.
@@ -198,7 +198,7 @@ Public Class DownloadListviewItem
                     Status = DownloadStatus.Failed
                 End If
             End Sub
-        sh.RunWorkerAsync()
+        worker.RunWorkerAsync()
     End Sub
 
     Public Sub StopDownload()
