@@ -16,7 +16,7 @@ Public Class Config
 
     ''' <summary>
     ''' Computed on every read, so it follows the current DpiScale; at a scale of 1.5 it is 2049 x
-    ''' 720*1.5 = 1080.
+    ''' 1080.
     ''' </summary>
     Public Shared ReadOnly Property MinimumSize As Size
         Get
